@@ -409,7 +409,7 @@ Public Class DynamicReport
                 For FieldNum = 1 To FieldsCount - 1
                     ' m_StrSumFields holds the positions found by SumFields, each followed by a
                     ' space.
-                    If InStr(m_StrSumFields, FieldNum.ToString) > 0 Then
+                    If InStr(" " & m_StrSumFields, " " & FieldNum.ToString & " ") > 0 Then
                         s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
                     Else
                         s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
@@ -454,7 +454,7 @@ Public Class DynamicReport
         s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "Sum</td>" & vbCrLf
         'Will only show the fields selected in SumFields Method.  Others will not be shown
         For FieldNum = 1 To FieldsCount - 1
-            If InStr(m_StrSumFields, FieldNum.ToString) > 0 Then
+            If InStr(" " & m_StrSumFields, " " & FieldNum.ToString & " ") > 0 Then
                 s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
             Else
                 s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
