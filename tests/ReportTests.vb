@@ -117,12 +117,11 @@ Public Class ReportTests
         File.Delete(TempPath & "DynamicReport001_files/header04.gif")
         Dim html As String = Populate(report, Sales())
 
-        Assert.Contains("background='DynamicReport001_files/header04.gif'", html)
+        For Each text As String In {"background='DynamicReport001_files/header04.gif'", "bgcolor='#C0DCC0'", "'bgcolor =#339933 align='left'>Region</td>",
+                                    "'bgcolor =#CCFFCC align='left'>Pens</td>", "' bgcolor =#339933 align='left'>Sum</td>"}
+            Assert.Contains(text, html)
+        Next
         Assert.True(File.Exists(TempPath & "DynamicReport001_files/header04.gif"))
-        Assert.Contains("bgcolor='#C0DCC0'", html)
-        Assert.Contains("'bgcolor =#339933 align='left'>Region</td>", html)
-        Assert.Contains("'bgcolor =#CCFFCC align='left'>Pens</td>", html)
-        Assert.Contains("' bgcolor =#339933 align='left'>Sum</td>", html)
         Assert.DoesNotContain("#6699ff", html)
     End Sub
 
