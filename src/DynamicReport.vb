@@ -131,7 +131,7 @@ Public Class DynamicReport
         ' Record length 55 matches InitValues: one 15-character field plus four 10-character
         ' fields. The theme ID is used directly as the record number, so Classic reads record 1
         ' and Transparent reads record 6.
-        FileOpen(1, strPath & "\DC_DynamicReport_Theme.dat", OpenMode.Random, OpenAccess.ReadWrite, OpenShare.Shared, 55)
+        FileOpen(1, strPath & "\DC_DynamicReport_Theme.dat", OpenMode.Random, OpenAccess.Read, OpenShare.Shared, 55)
         FileGet(1, oInitValues, int_ThemeID)
         With oInitValues
             m_HeaderFile = .Theme_ReportHeader.Trim

@@ -113,7 +113,10 @@ Public Class ReportTests
     <Fact>
     Public Sub ThemeSetsHeaderImageAndColours()
         Dim report As DynamicReport = NewReport(False, False, False)
-        report.ReadTheme(DynamicReport.Theme_ID.Green)
+        ' The theme file is held for reading only, as for a user without write rights to System32.
+        Using New FileStream(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Windows/System32/DC_DynamicReport_Theme.dat"), FileMode.Open, FileAccess.Read, FileShare.Read)
+            report.ReadTheme(DynamicReport.Theme_ID.Green)
+        End Using
         File.Delete(TempPath & "DynamicReport001_files/header04.gif")
         Dim html As String = Populate(report, Sales())
 
