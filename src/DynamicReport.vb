@@ -206,7 +206,7 @@ Public Class DynamicReport
         Dim GroupValBegin, GroupValEnd As String
         Dim lngCounter As Long
         Dim lngRecord As Long
-        Dim s4 As String = ""
+        Dim strHtml As String = ""
         Dim TableBorder As String = "1"
         Dim TableCellSpacing As String = "1"
         Dim TableCellPadding As String = "1"
@@ -268,7 +268,7 @@ Public Class DynamicReport
         intFileNum = FreeFile()
         FileOpen(intFileNum, strFileName, OpenMode.Binary, OpenAccess.Write)
 
-        s4 = s4 & "<div align=" & m_Alignment & "> " & vbCrLf
+        strHtml = strHtml & "<div align=" & m_Alignment & "> " & vbCrLf
 
         'Change the order of the image alignment in case of Right-To-Left
         If m_Alignment = "'right'" Then
@@ -282,22 +282,22 @@ Public Class DynamicReport
         FileCopy(strModulePath & "DCDR\" & m_HeaderFile, strTempPath & "DynamicReport001_files\" & m_HeaderFile)
 
         'Write the header of the report in the HTML file
-        s4 &= "<DIV align= " & m_Alignment & " >"
-        s4 &= "<TABLE id=AutoNumber1 style='BORDER-COLLAPSE: collapse; border-left-medium none; border-top-medium none; border-bottom-medium none' borderColor=#111111 " & vbCrLf
-        s4 &= "height=80 cellPadding=1 width='100%' background='DynamicReport001_files/" & m_HeaderFile & "' border=1 + align=" & m_LogoAlign & " dir=" & m_Direction & ">" & vbCrLf
-        s4 &= "<TBODY>" & vbCrLf
-        s4 &= "<TR>" & vbCrLf
-        s4 &= "<TD width=560 height=80 style='border-style: none; border-width: medium'>" & vbCrLf
-        s4 &= "<H1 dir=" & m_Direction & " align=" & m_Alignment & "><FONT color=#000080>" & m_HeaderText & "<FONT " & vbCrLf
-        s4 &= "size=+0></H1></TD>"
-        s4 &= "<TD width=200 height=80 style='border-left-style: none; border-left-width: medium; border-top-color: #111111; border-top-width: 1; border-bottom-color: #111111; border-bottom-width: 1'>" & vbCrLf
-        s4 &= "<IMG height=66 src='" & m_LogoFile & "' width=186 align=" & m_LogoAlign & ""
-        s4 &= " border=0></TD></TR></TBODY></TABLE>" & vbCrLf
-        s4 &= "</div>" & vbCrLf
-        s4 &= "<p>&nbsp;</p>"
-        s4 &= "<p>&nbsp;</p>"
-        s4 &= "<p>&nbsp;</p>"
-        s4 &= HeaderLines & vbCrLf
+        strHtml &= "<DIV align= " & m_Alignment & " >"
+        strHtml &= "<TABLE id=AutoNumber1 style='BORDER-COLLAPSE: collapse; border-left-medium none; border-top-medium none; border-bottom-medium none' borderColor=#111111 " & vbCrLf
+        strHtml &= "height=80 cellPadding=1 width='100%' background='DynamicReport001_files/" & m_HeaderFile & "' border=1 + align=" & m_LogoAlign & " dir=" & m_Direction & ">" & vbCrLf
+        strHtml &= "<TBODY>" & vbCrLf
+        strHtml &= "<TR>" & vbCrLf
+        strHtml &= "<TD width=560 height=80 style='border-style: none; border-width: medium'>" & vbCrLf
+        strHtml &= "<H1 dir=" & m_Direction & " align=" & m_Alignment & "><FONT color=#000080>" & m_HeaderText & "<FONT " & vbCrLf
+        strHtml &= "size=+0></H1></TD>"
+        strHtml &= "<TD width=200 height=80 style='border-left-style: none; border-left-width: medium; border-top-color: #111111; border-top-width: 1; border-bottom-color: #111111; border-bottom-width: 1'>" & vbCrLf
+        strHtml &= "<IMG height=66 src='" & m_LogoFile & "' width=186 align=" & m_LogoAlign & ""
+        strHtml &= " border=0></TD></TR></TBODY></TABLE>" & vbCrLf
+        strHtml &= "</div>" & vbCrLf
+        strHtml &= "<p>&nbsp;</p>"
+        strHtml &= "<p>&nbsp;</p>"
+        strHtml &= "<p>&nbsp;</p>"
+        strHtml &= HeaderLines & vbCrLf
 
         'Define specific variables for the HTML file
         lngCounter = 0
@@ -320,7 +320,7 @@ Public Class DynamicReport
 
         If m_ShowGroupNavigator Then
             'Define the group by fields 
-            s4 &= "<h2 align=" & m_Alignment & ">" & vbCrLf
+            strHtml &= "<h2 align=" & m_Alignment & ">" & vbCrLf
             oMaster.MoveFirst()
             ' Each row is compared with the next. When the value changes, a link is written for
             ' the group just finished. The last group has no following change, so it is written
@@ -339,15 +339,15 @@ Public Class DynamicReport
                     ' Links are numbered in the same order as the anchors in the second pass, so
                     ' the first group is Group000001 in both places.
                     GroupId = "Group" & ZeroPad(lngCounter.ToString, 6)
-                    s4 &= "<u><font color='#000080'><a href='#" & GroupId & "'>" & HtmlText(GroupValBegin) & "</a></font></u><br>" & vbCrLf
+                    strHtml &= "<u><font color='#000080'><a href='#" & GroupId & "'>" & HtmlText(GroupValBegin) & "</a></font></u><br>" & vbCrLf
                 End If
             Loop
             lngCounter += 1
             GroupId = "Group" & ZeroPad(lngCounter.ToString, 6)
-            s4 &= "<u><font color='#000080'><a href='#" & GroupId & "'>" & HtmlText(GroupValEnd) & "</a></font></u><br>" & vbCrLf
+            strHtml &= "<u><font color='#000080'><a href='#" & GroupId & "'>" & HtmlText(GroupValEnd) & "</a></font></u><br>" & vbCrLf
         End If
 
-        s4 &= "</h2>" & vbCrLf
+        strHtml &= "</h2>" & vbCrLf
 
         'Init the recordset and calculate the number of groups
         lngCounter = 0
@@ -357,30 +357,30 @@ Public Class DynamicReport
         'Define specific variables for the HTML file
         lngCounter += 1
         GroupId = "Group" & ZeroPad(lngCounter.ToString, 6)
-        s4 &= "<p></p>"
+        strHtml &= "<p></p>"
         'Used to create the group header bar with bookmarks to nevigate between groups
-        s4 &= "<table border='0' cellpadding='0' cellspacing='0' style='border-collapse: collapse' bordercolor='#111111' width='100%' id='AutoNumber1' bgcolor='" & m_GroupBookMarkBkColor & "'>"
-        s4 += "<tr><td width='100%'><p align=" & m_Alignment & "><b><font color='" & m_GroupHeaderForeColor & "'><a name='" & GroupId & "'>" & HtmlText(oMaster.Fields(m_GroupField).Value) & "</a></font></b></td></tr>"
-        s4 &= "</table>"
-        s4 &= "<p></p>"
-        s4 &= "<TABLE id=AutoNumber1 borderColor=#99ccff cellSpacing=" & TableCellSpacing & " cellPadding=" & TableCellPadding & " width='100%' border=" & TableBorder & " dir=" & m_Direction & " style='border-collapse: collapse'>"
-        s4 &= "<tr>" & vbCrLf
+        strHtml &= "<table border='0' cellpadding='0' cellspacing='0' style='border-collapse: collapse' bordercolor='#111111' width='100%' id='AutoNumber1' bgcolor='" & m_GroupBookMarkBkColor & "'>"
+        strHtml += "<tr><td width='100%'><p align=" & m_Alignment & "><b><font color='" & m_GroupHeaderForeColor & "'><a name='" & GroupId & "'>" & HtmlText(oMaster.Fields(m_GroupField).Value) & "</a></font></b></td></tr>"
+        strHtml &= "</table>"
+        strHtml &= "<p></p>"
+        strHtml &= "<TABLE id=AutoNumber1 borderColor=#99ccff cellSpacing=" & TableCellSpacing & " cellPadding=" & TableCellPadding & " width='100%' border=" & TableBorder & " dir=" & m_Direction & " style='border-collapse: collapse'>"
+        strHtml &= "<tr>" & vbCrLf
         'Init the caption
         For FieldNum = 0 To FieldsCount - 1
-            s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupHeaderBkColor & " align=" & m_Alignment & ">" & aCaption(FieldNum + 1) & "</td>" & vbCrLf
+            strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupHeaderBkColor & " align=" & m_Alignment & ">" & aCaption(FieldNum + 1) & "</td>" & vbCrLf
         Next
-        s4 &= "</tr>" & vbCrLf
+        strHtml &= "</tr>" & vbCrLf
 
         'Begin the report
         Do Until oMaster.EOF
-            s4 &= "<tr>" & vbCrLf
+            strHtml &= "<tr>" & vbCrLf
 
             'Store the old field in the temp variable and update the other variables
             GroupValBegin = CStr(oMaster.Fields(m_GroupField).Value)
 
             'Populate and format the table
             For FieldNum = 0 To FieldsCount - 1
-                s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupBkColor & " align=" & m_Alignment & ">" & HtmlText(oMaster.Fields(FieldNum).Value.ToString) & "</td>" & vbCrLf
+                strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupBkColor & " align=" & m_Alignment & ">" & HtmlText(oMaster.Fields(FieldNum).Value.ToString) & "</td>" & vbCrLf
             Next
 
             'Calculate the sum of columns achieved in SumFields Handler using aSumFields Collection
@@ -394,7 +394,7 @@ Public Class DynamicReport
             ' This looks ahead one row. The group footer below is written only when the next row's
             ' group value differs.
             GroupValEnd = CStr(oMaster.Fields(m_GroupField).Value)
-            s4 &= "</tr>" & vbCrLf
+            strHtml &= "</tr>" & vbCrLf
 
             'Quit if we reached the end of recordset
             If oMaster.EOF Then Exit Do
@@ -403,42 +403,42 @@ Public Class DynamicReport
             If GroupValEnd <> GroupValBegin Then
                 lngCounter += 1
                 GroupId = "Group" & ZeroPad(lngCounter.ToString, 6)
-                s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "Sum</td>" & vbCrLf
+                strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "Sum</td>" & vbCrLf
 
                 'Will only show the fields selected in SumFields Method.  Others will not be shown
                 For FieldNum = 1 To FieldsCount - 1
                     ' m_StrSumFields holds the positions found by SumFields, each followed by a
                     ' space.
                     If InStr(" " & m_StrSumFields, " " & FieldNum.ToString & " ") > 0 Then
-                        s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
+                        strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
                     Else
-                        s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
+                        strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
                     End If
                 Next
-                s4 &= "</tr>" & vbCrLf
+                strHtml &= "</tr>" & vbCrLf
 
                 'Specific commands used to close the group bar
-                s4 &= "</table>" & vbCrLf
+                strHtml &= "</table>" & vbCrLf
                 'Add report separator if the corresponding property is set
                 If m_PageBreak Then
-                    s4 &= "<table <tr height=17 style='page-break-before:always;height:12.75pt'></tr></table> " & vbCrLf
+                    strHtml &= "<table <tr height=17 style='page-break-before:always;height:12.75pt'></tr></table> " & vbCrLf
                 End If
 
-                'Redefine s4 to specify the group header bar 
-                s4 &= "<p></p>"
+                'Redefine strHtml to specify the group header bar 
+                strHtml &= "<p></p>"
                 'Group bar for next group
-                s4 &= "<table border='0' cellpadding='0' cellspacing='0' style='border-collapse: collapse' bordercolor='#111111' width='100%' id='AutoNumber1' bgcolor='" & m_GroupBookMarkBkColor & "'>"
-                s4 += "<tr><td width='100%'><p align=" & m_Alignment & "><b><font color='" & m_GroupHeaderForeColor & "'><a name='" & GroupId & "'>" & HtmlText(GroupValEnd) & "</a></font></b></td></tr>"
-                s4 &= "</table>"
-                s4 &= "<p></p>"
-                s4 &= "<TABLE id=AutoNumber1 borderColor=#99ccff cellSpacing=" & TableCellSpacing & " cellPadding=" & TableCellPadding & " width='100%' border=" & TableBorder & " dir=" & m_Direction & " style='border-collapse: collapse'>"
-                s4 &= "<tr>" & vbCrLf
+                strHtml &= "<table border='0' cellpadding='0' cellspacing='0' style='border-collapse: collapse' bordercolor='#111111' width='100%' id='AutoNumber1' bgcolor='" & m_GroupBookMarkBkColor & "'>"
+                strHtml += "<tr><td width='100%'><p align=" & m_Alignment & "><b><font color='" & m_GroupHeaderForeColor & "'><a name='" & GroupId & "'>" & HtmlText(GroupValEnd) & "</a></font></b></td></tr>"
+                strHtml &= "</table>"
+                strHtml &= "<p></p>"
+                strHtml &= "<TABLE id=AutoNumber1 borderColor=#99ccff cellSpacing=" & TableCellSpacing & " cellPadding=" & TableCellPadding & " width='100%' border=" & TableBorder & " dir=" & m_Direction & " style='border-collapse: collapse'>"
+                strHtml &= "<tr>" & vbCrLf
 
                 'Init the caption
                 For FieldNum = 0 To FieldsCount - 1
-                    s4 &= "<td align =" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupHeaderBkColor & " align=" & m_Alignment & ">" & aCaption(FieldNum + 1) & "</td>" & vbCrLf
+                    strHtml &= "<td align =" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & "bgcolor =" & m_GroupHeaderBkColor & " align=" & m_Alignment & ">" & aCaption(FieldNum + 1) & "</td>" & vbCrLf
                 Next
-                s4 &= "</tr>" & vbCrLf
+                strHtml &= "</tr>" & vbCrLf
 
                 'Reinit values for a new group
                 For FieldNum = 0 To FieldsCount - 1
@@ -451,23 +451,23 @@ Public Class DynamicReport
 
         ' This closes the last group, which the loop leaves through the EOF exit without writing a
         ' footer.
-        s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "Sum</td>" & vbCrLf
+        strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "Sum</td>" & vbCrLf
         'Will only show the fields selected in SumFields Method.  Others will not be shown
         For FieldNum = 1 To FieldsCount - 1
             If InStr(" " & m_StrSumFields, " " & FieldNum.ToString & " ") > 0 Then
-                s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
+                strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & aGroupVal(FieldNum).ToString & "</td>" & vbCrLf
             Else
-                s4 &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
+                strHtml &= "<td align=" & m_Alignment & " width=" & aColPercentage(FieldNum + 1) & " bgcolor =" & m_GroupFooterBkColor & " align=" & m_Alignment & ">" & "</td>" & vbCrLf
             End If
         Next
-        s4 &= "</tr>" & vbCrLf
-        s4 &= "</table>" & vbCrLf
+        strHtml &= "</tr>" & vbCrLf
+        strHtml &= "</table>" & vbCrLf
 
         'Write the report footer in the HTML file
-        s4 &= FooterLines
+        strHtml &= FooterLines
 
         'Update the file with the contents
-        FilePut(intFileNum, s4, lngRecord + 1, False)
+        FilePut(intFileNum, strHtml, lngRecord + 1, False)
 
         'Close the file and transfer it to the browser
         FileClose(intFileNum)
