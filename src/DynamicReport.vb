@@ -119,7 +119,7 @@ Public Class DynamicReport
     Public Sub ReadTheme(ByVal int_ThemeID As Theme_ID)
         'This routine reads the theme header, background, master table ... from the theme file
         Dim strPath As String
-        Dim WshShell As New Object
+        Dim WshShell As Object
         WshShell = CreateObject("WScript.Shell")
         strPath = WshShell.SpecialFolders("Fonts") 'Windows/Fonts
         ' This removes "Fonts" (5 characters) from the Fonts folder path and keeps the Windows
