@@ -205,12 +205,10 @@ Public Class DynamicReport
         Dim intFileNum As Integer
         Dim GroupValBegin, GroupValEnd As String
         Dim lngCounter As Long
-        Dim lngRecord As Long
         Dim strHtml As String = ""
         Dim TableBorder As String = "1"
         Dim TableCellSpacing As String = "1"
         Dim TableCellPadding As String = "1"
-        Dim TableColor As String = "#000080"
         Dim TotalSumWidth As Integer
         Dim GroupId As String
         Dim FieldNum As Integer
@@ -467,7 +465,7 @@ Public Class DynamicReport
         strHtml &= FooterLines
 
         'Update the file with the contents
-        FilePut(intFileNum, strHtml, lngRecord + 1, False)
+        FilePut(intFileNum, strHtml, 1, False)
 
         'Close the file and transfer it to the browser
         FileClose(intFileNum)
